@@ -1,0 +1,142 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class Config
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.FolderBrowserDialog = New System.Windows.Forms.FolderBrowserDialog()
+        Me.btnPlay = New System.Windows.Forms.Button()
+        Me.Button1 = New System.Windows.Forms.Button()
+        Me.Button2 = New System.Windows.Forms.Button()
+        Me.btnOpenFolder = New System.Windows.Forms.Button()
+        Me.btnFixIcons = New System.Windows.Forms.Button()
+        Me.SuspendLayout()
+        '
+        'FolderBrowserDialog
+        '
+        Me.FolderBrowserDialog.Description = "Please select a folder to use. This will move over all the files and folders to " &
+    "the directory you select! THE NEW DIRECTORY MUST BE EMPTY!"
+        '
+        'btnPlay
+        '
+        Me.btnPlay.BackColor = System.Drawing.Color.Black
+        Me.btnPlay.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
+        Me.btnPlay.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.btnPlay.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnPlay.ForeColor = System.Drawing.Color.White
+        Me.btnPlay.Location = New System.Drawing.Point(13, 43)
+        Me.btnPlay.Margin = New System.Windows.Forms.Padding(4, 3, 4, 3)
+        Me.btnPlay.Name = "btnPlay"
+        Me.btnPlay.Size = New System.Drawing.Size(152, 25)
+        Me.btnPlay.TabIndex = 74
+        Me.btnPlay.Text = "Change Path"
+        Me.btnPlay.UseVisualStyleBackColor = False
+        '
+        'Button1
+        '
+        Me.Button1.BackColor = System.Drawing.Color.Black
+        Me.Button1.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
+        Me.Button1.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.Button1.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Button1.ForeColor = System.Drawing.Color.White
+        Me.Button1.Location = New System.Drawing.Point(13, 74)
+        Me.Button1.Margin = New System.Windows.Forms.Padding(4, 3, 4, 3)
+        Me.Button1.Name = "Button1"
+        Me.Button1.Size = New System.Drawing.Size(152, 25)
+        Me.Button1.TabIndex = 75
+        Me.Button1.Text = "Fix Permissions"
+        Me.Button1.UseVisualStyleBackColor = False
+        '
+        'Button2
+        '
+        Me.Button2.BackColor = System.Drawing.Color.Black
+        Me.Button2.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
+        Me.Button2.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.Button2.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Button2.ForeColor = System.Drawing.Color.White
+        Me.Button2.Location = New System.Drawing.Point(13, 136)
+        Me.Button2.Margin = New System.Windows.Forms.Padding(4, 3, 4, 3)
+        Me.Button2.Name = "Button2"
+        Me.Button2.Size = New System.Drawing.Size(152, 25)
+        Me.Button2.TabIndex = 76
+        Me.Button2.Text = "Back"
+        Me.Button2.UseVisualStyleBackColor = False
+        '
+        'btnOpenFolder
+        '
+        Me.btnOpenFolder.BackColor = System.Drawing.Color.Black
+        Me.btnOpenFolder.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
+        Me.btnOpenFolder.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.btnOpenFolder.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnOpenFolder.ForeColor = System.Drawing.Color.White
+        Me.btnOpenFolder.Location = New System.Drawing.Point(13, 12)
+        Me.btnOpenFolder.Margin = New System.Windows.Forms.Padding(4, 3, 4, 3)
+        Me.btnOpenFolder.Name = "btnOpenFolder"
+        Me.btnOpenFolder.Size = New System.Drawing.Size(152, 25)
+        Me.btnOpenFolder.TabIndex = 77
+        Me.btnOpenFolder.Text = "Open Folder"
+        Me.btnOpenFolder.UseVisualStyleBackColor = False
+        '
+        'btnFixIcons
+        '
+        Me.btnFixIcons.BackColor = System.Drawing.Color.Black
+        Me.btnFixIcons.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
+        Me.btnFixIcons.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.btnFixIcons.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnFixIcons.ForeColor = System.Drawing.Color.White
+        Me.btnFixIcons.Location = New System.Drawing.Point(13, 105)
+        Me.btnFixIcons.Margin = New System.Windows.Forms.Padding(4, 3, 4, 3)
+        Me.btnFixIcons.Name = "btnFixIcons"
+        Me.btnFixIcons.Size = New System.Drawing.Size(152, 25)
+        Me.btnFixIcons.TabIndex = 78
+        Me.btnFixIcons.Text = "Fix Icon Cache"
+        Me.btnFixIcons.UseVisualStyleBackColor = False
+        '
+        'Config
+        '
+        Me.AcceptButton = Me.Button2
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
+        Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(192, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+        Me.ClientSize = New System.Drawing.Size(178, 171)
+        Me.ControlBox = False
+        Me.Controls.Add(Me.btnFixIcons)
+        Me.Controls.Add(Me.btnOpenFolder)
+        Me.Controls.Add(Me.Button2)
+        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.btnPlay)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.Name = "Config"
+        Me.ShowIcon = False
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "Config Options"
+        Me.TopMost = True
+        Me.ResumeLayout(False)
+
+    End Sub
+
+    Friend WithEvents FolderBrowserDialog As FolderBrowserDialog
+    Friend WithEvents btnPlay As Button
+    Friend WithEvents Button1 As Button
+    Friend WithEvents Button2 As Button
+    Friend WithEvents btnOpenFolder As Button
+    Friend WithEvents btnFixIcons As Button
+End Class
