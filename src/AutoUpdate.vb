@@ -33,6 +33,7 @@ Public Class AutoUpdate
     Private onlineServer As Integer
     Private newPoint As New Point()
     Private logo As Integer = 0
+    Private constructed As Boolean = False
 
 
     <DllImport("shell32.dll", SetLastError:=True)>
@@ -74,6 +75,7 @@ Public Class AutoUpdate
         ScaleDPI(Me)
         ScaleDPIFont(Me)
         ResumeLayout()
+        constructed = True
     End Sub
 
     Private Sub ab_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown, pBoxMain.MouseDown
@@ -907,6 +909,9 @@ Public Class AutoUpdate
     End Sub
 
     Private Sub Form1_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
+        ' Mono raises Shown inside the Visible = True that fixperm and fixicons set before End; Windows
+        ' raises it later, from the message loop.
+        If Not constructed Then Exit Sub
         Try
             Application.DoEvents()
             SuspendLayout()
@@ -1065,13 +1070,13 @@ Public Class AutoUpdate
         Try
             If sizeUp Then
                 If Me.Height < sizeLarge Then
-                    MoveWindow(Me.Handle, Me.Left, Me.Top, Me.Width, Me.Height + 4, True)
+                    SetBounds(Me.Left, Me.Top, Me.Width, Me.Height + 4)
                 Else
                     tmrSize.Enabled = False
                 End If
             Else
                 If Me.Height > sizeSmall Then
-                    MoveWindow(Me.Handle, Me.Left, Me.Top, Me.Width, Me.Height - 4, True)
+                    SetBounds(Me.Left, Me.Top, Me.Width, Me.Height - 4)
                 Else
                     tmrSize.Enabled = False
                 End If
@@ -1196,7 +1201,10 @@ Public Class AutoUpdate
 
     Private Sub SetupStartup()
         Try
-            SetCurrentProcessExplicitAppUserModelID("Nova_Quest_Application")
+            Try
+                SetCurrentProcessExplicitAppUserModelID("Nova_Quest_Application")
+            Catch
+            End Try
 
             Dim args() As String
             args = Environment.GetCommandLineArgs()
@@ -1315,6 +1323,10 @@ Public Class AutoUpdate
     End Sub
 
     Private Sub AutoUpdate_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        ' Changing ShowInTaskbar recreates the handle, and Mono raises Load again for the new one.
+        Static loaded As Boolean
+        If loaded Then Return
+        loaded = True
         Me.Focus()
         Me.Show()
         Me.ShowInTaskbar = False

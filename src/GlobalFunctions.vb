@@ -14,9 +14,49 @@ Module GlobalFunctions
 #End Region
 
 #Region "Private Varibles"
-    Private Declare Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    ' Managed INI read and write with the kernel32 names and parameters, so DBRead and DBWrite work
+    ' where kernel32 is not to be had: sections and keys match without case, values are trimmed.
+    Private Function GetPrivateProfileString(ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+        Dim lines As String() = If(File.Exists(lpFileName), File.ReadAllLines(lpFileName), New String() {})
+        Dim index As Integer = FindProfileKey(lines, lpApplicationName, lpKeyName, 0)
+        If index >= 0 Then lpDefault = lines(index).Substring(lines(index).IndexOf("="c) + 1).Trim()
+        lpReturnedString.Append(Left(lpDefault, nSize - 1))
+        Return lpReturnedString.Length
+    End Function
 
-    Private Declare Function WritePrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+    Private Function WritePrivateProfileString(ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+        Dim lines As New List(Of String)(If(File.Exists(lpFileName), File.ReadAllLines(lpFileName), New String() {}))
+        Dim sectionEnd As Integer
+        Dim index As Integer = FindProfileKey(lines.ToArray(), lpApplicationName, lpKeyName, sectionEnd)
+        If index >= 0 Then
+            lines(index) = lpKeyName & "=" & lpString
+        Else
+            If sectionEnd < 0 Then
+                lines.Add("[" & lpApplicationName & "]")
+                sectionEnd = lines.Count
+            End If
+            lines.Insert(sectionEnd, lpKeyName & "=" & lpString)
+        End If
+        File.WriteAllLines(lpFileName, lines)
+        Return 1
+    End Function
+
+    ' The line of the key in the section, or -1; sectionEnd is the line after the section's last entry, or -1.
+    Private Function FindProfileKey(lines As String(), section As String, key As String, ByRef sectionEnd As Integer) As Integer
+        Dim current As String = Nothing
+        sectionEnd = -1
+        For i As Integer = 0 To lines.Length - 1
+            Dim line As String = lines(i).Trim()
+            If line.StartsWith("[") AndAlso line.EndsWith("]") Then
+                current = line.Substring(1, line.Length - 2).Trim()
+                If String.Equals(current, section, StringComparison.OrdinalIgnoreCase) Then sectionEnd = i + 1
+            ElseIf String.Equals(current, section, StringComparison.OrdinalIgnoreCase) AndAlso line.Contains("=") Then
+                If String.Equals(line.Split("="c)(0).Trim(), key, StringComparison.OrdinalIgnoreCase) Then Return i
+                sectionEnd = i + 1
+            End If
+        Next
+        Return -1
+    End Function
 
     Private Declare Function GetPrivateProfileInt Lib "kernel32.dll" Alias "GetPrivateProfileIntA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal nDefault As Integer, ByVal lpFileName As String) As Integer
 
@@ -24,7 +64,6 @@ Module GlobalFunctions
 
     Private ReadOnly RandomObject As New Object()
     Private currentUserIdentity As WindowsIdentity = System.Security.Principal.WindowsIdentity.GetCurrent()
-    Private sid As SecurityIdentifier = currentUserIdentity.User
 #End Region
 
 #Region "Public Functions"
@@ -82,7 +121,7 @@ Module GlobalFunctions
             End If
         End Using
         AutoUpdate.btnLog.Visible = True
-        AutoUpdate.Label4.Visible = True
+        AutoUpdate.Label3.Visible = True
     End Sub
 
     Public Sub WriteLog(Message As String, ErrorEX As ZipErrorEventArgs)
@@ -91,7 +130,7 @@ Module GlobalFunctions
             writer.WriteLine(CurrTime.Day & "-" & CurrTime.Month & " " & CurrTime.Hour & ":" & CurrTime.Minute & " - " & Message & " --- " & ErrorEX.ToString)
         End Using
         AutoUpdate.btnLog.Visible = True
-        AutoUpdate.Label4.Visible = True
+        AutoUpdate.Label3.Visible = True
     End Sub
 
     Public Sub CreateDirectory(foldername As String)
@@ -109,7 +148,7 @@ Module GlobalFunctions
         Try
             Dim dInfo As DirectoryInfo = New DirectoryInfo(fullPath)
             Dim dSecurity As DirectorySecurity = dInfo.GetAccessControl()
-            dSecurity.AddAccessRule(New FileSystemAccessRule(sid, FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.NoPropagateInherit, AccessControlType.Allow))
+            dSecurity.AddAccessRule(New FileSystemAccessRule(currentUserIdentity.User, FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.NoPropagateInherit, AccessControlType.Allow))
             dSecurity.AddAccessRule(New FileSystemAccessRule(New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing), FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.NoPropagateInherit, AccessControlType.Allow))
             dInfo.SetAccessControl(dSecurity)
         Catch
