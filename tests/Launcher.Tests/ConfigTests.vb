@@ -35,12 +35,10 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub FixIconCacheButtonRelaunchesTheLauncherToDeleteTheCache()
-        Installed("1.0.0.2", "1.0.0.1")
-        Publish("game:1.0.0.1", "images:1.0.0.1", "game:1.0.0.2")
+        UpToDate()
         Dim cache As String = Path.Combine(Directory.CreateDirectory(InFolder("AppData", "Local")).FullName, "IconCache.db")
         File.WriteAllText(cache, "")
-        StartLauncher()
-        WaitFor(Function() Log().Contains("Launcher OK."), "the update check")
+        StartAndCheck()
         Xdo("Nova Quest - Launcher", "mousemove --window %1 403 14 click 1")
         Xdo("Config Options", "mousemove --window %1 89 117 click 1")
         WaitFor(Function() Not File.Exists(cache), "the icon cache to be deleted")

@@ -60,6 +60,11 @@ Public MustInherit Class Harness
         File.WriteAllText(Path.Combine(Folder, "Images", "image.version"), imageVersion)
     End Sub
 
+    Protected Sub UpToDate()
+        Installed("1.0.0.2", "1.0.0.1")
+        Publish("game:1.0.0.1", "images:1.0.0.1", "game:1.0.0.2")
+    End Sub
+
     Protected Function InFolder(ParamArray parts As String()) As String
         Return Path.Combine({Folder}.Concat(parts).ToArray())
     End Function
@@ -136,6 +141,12 @@ Public MustInherit Class Harness
         info.EnvironmentVariables("HOME") = Folder
         Dim launcher As Process = Process.Start(info)
         started.Add(launcher)
+        Return launcher
+    End Function
+
+    Protected Function StartAndCheck() As Process
+        Dim launcher As Process = StartLauncher()
+        WaitFor(Function() Log().Contains("Launcher OK."), "the update check")
         Return launcher
     End Function
 

@@ -5,14 +5,12 @@ Public Class StartupTests
     Inherits Harness
 
     Public Sub New()
-        Installed("1.0.0.2", "1.0.0.1")
-        Publish("game:1.0.0.1", "images:1.0.0.1", "game:1.0.0.2")
+        UpToDate()
     End Sub
 
     <Fact>
     Public Sub StartWritesTheLogTheFoldersAndTheShortcut()
-        StartLauncher()
-        WaitFor(Function() Log().Contains("Launcher OK."), "the update check")
+        StartAndCheck()
         Assert.Equal({"Started launcher...", "Launcher OK."}, File.ReadAllLines(InFolder("Launcher.log")))
         Assert.True(Directory.Exists(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "/Nova Quest - InstallDir"))
         Assert.Equal({"TargetPath=" & Bin.TrimEnd("/"c) & "\Launcher.exe", "WorkingDirectory=" & Bin.TrimEnd("/"c), "WindowStyle=4"}, File.ReadAllLines(InFolder("eol.lnk")))
@@ -21,8 +19,7 @@ Public Class StartupTests
     <Fact>
     Public Sub ExitDeletesPendingOverwritesAndEnds()
         File.WriteAllText(InFolder("Nova Quest.dll.PendingOverwrite"), "")
-        Dim launcher As Process = StartLauncher()
-        WaitFor(Function() Log().Contains("Launcher OK."), "the update check")
+        Dim launcher As Process = StartAndCheck()
         Xdo("Nova Quest - Launcher", "mousemove --window %1 461 14 click 1")
         Assert.True(launcher.WaitForExit(10000))
         Assert.False(File.Exists(InFolder("Nova Quest.dll.PendingOverwrite")))

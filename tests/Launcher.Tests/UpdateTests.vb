@@ -56,8 +56,7 @@ Public Class UpdateTests
 
     <Fact>
     Public Sub UpToDateStartEnablesLaunch()
-        Installed("1.0.0.2", "1.0.0.1")
-        Publish("game:1.0.0.1", "images:1.0.0.1", "game:1.0.0.2")
+        UpToDate()
         RunForm(Sub(form)
                     Assert.True(form.btnPlay.Enabled)
                     Assert.Equal("Launch Game", form.btnPlay.Text)
@@ -84,10 +83,8 @@ Public Class UpdateTests
 
     <Fact>
     Public Sub LaunchGameStartsTheGameAndEnds()
-        Installed("1.0.0.2", "1.0.0.1")
-        Publish("game:1.0.0.1", "images:1.0.0.1", "game:1.0.0.2")
-        Dim launcher As Process = StartLauncher()
-        WaitFor(Function() Log().Contains("Launcher OK."), "the update check")
+        UpToDate()
+        Dim launcher As Process = StartAndCheck()
         Xdo("Nova Quest - Launcher", "mousemove --window %1 264 221 click 1")
         Assert.True(launcher.WaitForExit(10000))
         WaitFor(Function() File.Exists(InFolder("Nova Quest.ran")), "the game")
@@ -96,10 +93,8 @@ Public Class UpdateTests
 
     <Fact>
     Public Sub AutoLaunchIsSavedAndLaunchesAtTheNextStart()
-        Installed("1.0.0.2", "1.0.0.1")
-        Publish("game:1.0.0.1", "images:1.0.0.1", "game:1.0.0.2")
-        Dim first As Process = StartLauncher()
-        WaitFor(Function() Log().Contains("Launcher OK."), "the update check")
+        UpToDate()
+        Dim first As Process = StartAndCheck()
         Xdo("Nova Quest - Launcher", "mousemove --window %1 375 232 click 1")
         Xdo("^Launcher$", "key Return")
         Thread.Sleep(1000) ' the note goes before the window takes clicks again
