@@ -10,14 +10,16 @@ export MONO_IOMAP=all SITE_ROOT=${SITE_ROOT:-$BUILD/www} GAMES=$BUILD/games PATH
 dpkg -s mono-devel ca-certificates-mono xvfb xdotool openssl >/dev/null 2>&1 || {
   apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y mono-devel ca-certificates-mono xvfb xdotool openssl; }
 grep -q " novaquest.example" /etc/hosts || echo "127.0.0.1 novaquest.example" >> /etc/hosts
-mkdir -p "$BUILD/cert" "$SITE_ROOT" "$BUILD/path"
-if [ ! -f /usr/local/share/ca-certificates/novaquest.crt ] || [ ! -f "$BUILD/cert/site.pfx" ]; then
+mkdir -p "$SITE_ROOT" "$BUILD/path"
+CERT=/usr/local/share/novaquest   # one certificate for the machine, trusted once
+if [ ! -f /usr/local/share/ca-certificates/novaquest.crt ] || [ ! -f "$CERT/site.pfx" ]; then
+  mkdir -p "$CERT"
   openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=novaquest.example" \
-    -addext "subjectAltName=DNS:novaquest.example" -keyout "$BUILD/cert/site.key" -out "$BUILD/cert/site.crt" 2> /dev/null
+    -addext "subjectAltName=DNS:novaquest.example" -keyout "$CERT/site.key" -out "$CERT/site.crt" 2> /dev/null
   openssl pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -passout pass: \
-    -inkey "$BUILD/cert/site.key" -in "$BUILD/cert/site.crt" -out "$BUILD/cert/site.pfx"
-  cp "$BUILD/cert/site.crt" /usr/local/share/ca-certificates/novaquest.crt
-  update-ca-certificates > /dev/null
+    -inkey "$CERT/site.key" -in "$CERT/site.crt" -out "$CERT/site.pfx"
+  cp "$CERT/site.crt" /usr/local/share/ca-certificates/novaquest.crt
+  update-ca-certificates --fresh > /dev/null
 fi
 key="/etc/mono/registry/LocalMachine/software/microsoft/net framework setup/ndp/v4/full"
 [ -f "$key/values.xml" ] || { mkdir -p "$key"; echo '<values><value name="Release" type="int">528040</value></values>' > "$key/values.xml"; }
@@ -35,7 +37,7 @@ dotnet build "$BUILD/next/src/Launcher.vbproj" -v q -nologo -clp:NoSummary -p:Ve
 LAUNCHER=$ROOT/src/bin/Debug/net48/Launcher.exe
 
 pkill -f "Site.exe serve" || true
-mono "$BUILD/Site/Site.exe" serve "$SITE_ROOT" "$BUILD/cert/site.pfx" > "$BUILD/site.log" 2>&1 &
+mono "$BUILD/Site/Site.exe" serve "$SITE_ROOT" "$CERT/site.pfx" > "$BUILD/site.log" 2>&1 &
 SITE_PID=$!
 for i in $(seq 100); do (exec 3<> /dev/tcp/127.0.0.1/80) 2> /dev/null && break; sleep 0.1; done
 [ -f "$SITE_ROOT/server.uptime" ] || printf '1\r\n' > "$SITE_ROOT/server.uptime"
