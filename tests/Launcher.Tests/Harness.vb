@@ -11,13 +11,14 @@ Public MustInherit Class Harness
     Protected Shared ReadOnly SiteRoot As String = Environment.GetEnvironmentVariable("SITE_ROOT")
     Protected Shared ReadOnly Games As String = Environment.GetEnvironmentVariable("GAMES")
     Protected Shared ReadOnly Bin As String = AppDomain.CurrentDomain.BaseDirectory
-    Protected Shared ReadOnly InstallDat As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Nova Quest - InstallDir\Important.dat"
+    Protected Shared ReadOnly InstallDir As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Nova Quest - InstallDir\"
+    Protected Shared ReadOnly InstallDat As String = InstallDir & "Important.dat"
     Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "novaquest-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly savedDat As String
     Private ReadOnly started As New List(Of Process)
 
     Protected Sub New()
-        GlobalFunctions.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Nova Quest - InstallDir\")
+        GlobalFunctions.CreateDirectory(InstallDir)
         savedDat = If(File.Exists(InstallDat), File.ReadAllText(InstallDat), Nothing)
         Directory.CreateDirectory(Folder)
         DBWrite(InstallDat, "Path", "Dir", Folder)

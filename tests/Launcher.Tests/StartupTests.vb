@@ -4,20 +4,18 @@ Imports Launcher
 Public Class StartupTests
     Inherits Harness
 
-    Public Sub New()
-        UpToDate()
-    End Sub
-
     <Fact>
     Public Sub StartWritesTheLogTheFoldersAndTheShortcut()
+        UpToDate()
         StartAndCheck()
         Assert.Equal({"Started launcher...", "Launcher OK."}, File.ReadAllLines(InFolder("Launcher.log")))
-        Assert.True(Directory.Exists(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "/Nova Quest - InstallDir"))
+        Assert.True(Directory.Exists(InstallDir))
         Assert.Equal({"TargetPath=" & Bin.TrimEnd("/"c) & "\Launcher.exe", "WorkingDirectory=" & Bin.TrimEnd("/"c), "WindowStyle=4"}, File.ReadAllLines(InFolder("eol.lnk")))
     End Sub
 
     <Fact>
     Public Sub ExitDeletesPendingOverwritesAndEnds()
+        UpToDate()
         File.WriteAllText(InFolder("Nova Quest.dll.PendingOverwrite"), "")
         Dim launcher As Process = StartAndCheck()
         Xdo("Nova Quest - Launcher", "mousemove --window %1 461 14 click 1")
