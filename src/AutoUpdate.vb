@@ -448,6 +448,7 @@ Public Class AutoUpdate
                                 ' EXTRACT
                                 Dim ZipToUnpack As String = CPath & "package.zip"
                                 Dim TargetDir As String = CPath
+                                Dim extractError As Exception = Nothing
                                 Using zip1 As ZipFile = ZipFile.Read(ZipToUnpack)
                                     zip1.ZipErrorAction = ZipErrorAction.InvokeErrorEvent
                                     totalFiles = zip1.Count
@@ -462,6 +463,7 @@ Public Class AutoUpdate
                                             End If
                                             entry.Extract(TargetDir, ExtractExistingFileAction.OverwriteSilently)
                                         Catch ex As Exception
+                                            extractError = ex
                                             WriteLog("We could not extract data. This could be due to an AV deleting the files, or simply the files could NOT be written. Try deleting your C:/ProgramData/Nova Quest/ files first (C:/ProgramData is a hidden folder!). If you have an AV program that blocks the file, please submit the false positive to the forums.", ex)
                                         End Try
                                     Next
@@ -475,6 +477,7 @@ Public Class AutoUpdate
                                 updateCountFinish += 1
                                 cpbMain.Bar1.Value = CInt((updateCountFinish / updateCountMax) * 100)
                                 Try
+                                    If extractError IsNot Nothing Then Throw extractError
                                     If f(fileCount - 1).VType = 1 Then
                                         If hash_generator(CPath & "Nova Quest.tmp") <> f(fileCount - 1).CheckSumExe Then
                                             Label1.Text = "Error: Update is invalid, please try again later! (2)"
@@ -1095,12 +1098,13 @@ Public Class AutoUpdate
             Dim hasher As MD5 = MD5.Create()
             Dim hash As Byte()
             ' Compute the hash of the fileStream.
-            Dim stream As FileStream = File.OpenRead(file_name)
-            stream.Position = 0
-            hash = hasher.ComputeHash(stream)
-            Dim s As String = PrintByteArray(hash)
-            stream.Close()
-            Return s
+            Using stream As FileStream = File.OpenRead(file_name)
+                stream.Position = 0
+                hash = hasher.ComputeHash(stream)
+                Dim s As String = PrintByteArray(hash)
+                stream.Close()
+                Return s
+            End Using
         Catch ex As Exception
             Label1.Text = "Error: Unknown Error"
             WriteLog("Unknown Error, but caught the exception.", ex)

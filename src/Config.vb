@@ -36,7 +36,7 @@ Public Class Config
             ' Lets the loading form paint before the copy blocks the UI thread.
             Application.DoEvents()
 
-            If (IO.Directory.GetFiles(newdir).Length > 0) Then
+            If (IO.Directory.GetFileSystemEntries(newdir).Length > 0) Then
                 MessageBox.Show("The selected directory MUST be empty!")
                 Loading.Close()
                 Me.Visible = True
@@ -111,7 +111,9 @@ Public Class Config
             ' throws, and the empty Catch just restores the form.
             procStartInfo.Verb = "runas"
             ' Blocks here until the elevated instance exits, keeping the loading form up.
-            Process.Start(procStartInfo).WaitForExit()
+            Using fixer As Process = Process.Start(procStartInfo)
+                fixer.WaitForExit()
+            End Using
         Catch
         End Try
         Loading.Close()
@@ -130,7 +132,7 @@ Public Class Config
     End Sub
 
     Private Sub OpenFolder_Click(sender As Object, e As EventArgs) Handles btnOpenFolder.Click
-        Process.Start(CPath)
+        Process.Start(CPath)?.Dispose()
     End Sub
 
     Private Sub btnFixIcons_Click(sender As Object, e As EventArgs) Handles btnFixIcons.Click
@@ -143,7 +145,9 @@ Public Class Config
             procStartInfo.Arguments = "fixicons"
             procStartInfo.WindowStyle = ProcessWindowStyle.Hidden
             procStartInfo.Verb = "runas"
-            Process.Start(procStartInfo).WaitForExit()
+            Using fixer As Process = Process.Start(procStartInfo)
+                fixer.WaitForExit()
+            End Using
         Catch
         End Try
         Loading.Close()

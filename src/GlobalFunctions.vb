@@ -149,7 +149,7 @@ Module GlobalFunctions
             Dim dInfo As DirectoryInfo = New DirectoryInfo(fullPath)
             Dim dSecurity As DirectorySecurity = dInfo.GetAccessControl()
             dSecurity.AddAccessRule(New FileSystemAccessRule(currentUserIdentity.User, FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.NoPropagateInherit, AccessControlType.Allow))
-            dSecurity.AddAccessRule(New FileSystemAccessRule(New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing), FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.NoPropagateInherit, AccessControlType.Allow))
+            dSecurity.AddAccessRule(New FileSystemAccessRule(New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing), FileSystemRights.ReadAndExecute, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.NoPropagateInherit, AccessControlType.Allow))
             dInfo.SetAccessControl(dSecurity)
         Catch
 
@@ -171,10 +171,13 @@ Module GlobalFunctions
     Public Sub CheckIfRunningAndKill()
         Try
             Dim runningProcesses = System.Diagnostics.Process.GetProcesses()
-            Dim selectedProcesses = From p In runningProcesses Where p.ProcessName = "Ember Online"
+            Dim selectedProcesses = From p In runningProcesses Where p.ProcessName = "Nova Quest"
 
             For Each p In selectedProcesses
-                p.Kill()
+                Try
+                    p.Kill()
+                Catch
+                End Try
             Next
         Catch
 
@@ -189,7 +192,10 @@ Module GlobalFunctions
             Dim selectedProcesses = From p In runningProcesses Where p.ProcessName = "Launcher" And p.Id <> Process.GetCurrentProcess().Id
 
             For Each p In selectedProcesses
-                p.Kill()
+                Try
+                    p.Kill()
+                Catch
+                End Try
             Next
         Catch
 

@@ -6,14 +6,18 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub ChangePathMovesTheInstallIntoAnEmptyFolderAndSavesIt()
-        Dim old As String = InFolder("old"), full As String = InFolder("full"), target As String = InFolder("new")
+        Dim old As String = InFolder("old"), full As String = InFolder("full"), nested As String = InFolder("nested"), target As String = InFolder("new")
         DBWrite(InstallDat, "Path", "Dir", old)
         Directory.CreateDirectory(full)
         File.WriteAllText(Path.Combine(full, "file.txt"), "")
+        Directory.CreateDirectory(Path.Combine(nested, "sub"))
         Directory.CreateDirectory(target)
         Publish()
         RunForm(Sub(form)
                     Answer(("Config Options", Sub(config) ChangePath(config, full)),
+                           ("Browse For Folder", Sub(dialog) CType(dialog.AcceptButton, Button).PerformClick()),
+                           ("", Sub(message) message.Close()),
+                           ("Config Options", Sub(config) ChangePath(config, nested)),
                            ("Browse For Folder", Sub(dialog) CType(dialog.AcceptButton, Button).PerformClick()),
                            ("", Sub(message) message.Close()),
                            ("Config Options", Sub(config) ChangePath(config, target)),
@@ -22,6 +26,7 @@ Public Class ConfigTests
                     form.Button1.PerformClick()
                 End Sub)
         Assert.Equal({"file.txt"}, Directory.GetFiles(full).Select(AddressOf Path.GetFileName))
+        Assert.Equal({"sub"}, Directory.GetFileSystemEntries(nested).Select(AddressOf Path.GetFileName))
         Assert.False(Directory.Exists(old))
         Assert.True(File.Exists(Path.Combine(target, "Launcher.log")))
         Assert.True(Directory.Exists(Path.Combine(target, "Images")))

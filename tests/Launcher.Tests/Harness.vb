@@ -121,14 +121,20 @@ Public MustInherit Class Harness
     End Sub
 
     ' Answers the windows that the program opens on this thread, in order: each step is taken once a
-    ' visible window with that title is open, and runs from the message loop, so it may open more.
+    ' visible window with that title is open, and runs from the message loop, so it may open more. A step
+    ' that waits 30 s closes the dialogs instead, so the test goes on to fail at its checks.
     Protected Shared Sub Answer(ParamArray steps As (Title As String, Act As Action(Of Form))())
-        Dim index As Integer = 0
+        Dim index As Integer = 0, waited As Integer = 0
         Dim timer As New Windows.Forms.Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    If index >= steps.Length Then timer.Stop() : Return
                                    Dim current As (Title As String, Act As Action(Of Form)) = steps(index)
                                    Dim window As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso f.Text = current.Title)
+                                   waited = If(window Is Nothing, waited + 1, 0)
+                                   If waited > 300 Then
+                                       timer.Stop()
+                                       Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
+                                   End If
                                    If window Is Nothing Then Return
                                    index += 1
                                    window.BeginInvoke(Sub() current.Act(window))

@@ -79,6 +79,10 @@ Public Class UpdateTests
                     End Sub)
             Assert.Empty(Directory.GetFiles(Folder, "Nova Quest.*"))
         Next
+        Directory.CreateDirectory(InFolder("Images", "1.0.0.1.txt")) ' an image that can't be written
+        Publish("game:1.0.0.1", "images:1.0.0.1")
+        RunForm(Sub(form) Assert.Equal("Error: Update failed, please try again later! (5)", form.Label1.Text))
+        Assert.False(File.Exists(InFolder("Images", "image.version")))
     End Sub
 
     <Fact>
