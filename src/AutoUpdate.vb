@@ -14,7 +14,7 @@ Imports Microsoft.Win32
 Public Class AutoUpdate
     Private finished As Boolean = False
     Private domain As String = "https://novaquest.example/autoUpdate/"
-    Private versonFile As String = domain & "novaquest.version"
+    Private versionFile As String = domain & "novaquest.version"
     Private downloaded As Boolean = False
     Private uptimeFile As String = "http://novaquest.example/server.uptime"
     Private totalFiles As Integer
@@ -26,7 +26,7 @@ Public Class AutoUpdate
     Dim sizeLarge As Integer = 435
     Dim sizeUp As Boolean = False
     Private started As Boolean = False
-    Private HL As Boolean
+    Private logHighlighted As Boolean
     Private willNavigate As Boolean
     Private badpage As Boolean
     Private X, Y As Integer
@@ -44,7 +44,7 @@ Public Class AutoUpdate
     Friend Shared Function MoveWindow(hWnd As IntPtr, X As Integer, Y As Integer, nWidth As Integer, nHeight As Integer, bRepaint As Boolean) As Boolean
     End Function
 
-    Private Sub Form1_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub AutoUpdate_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim oGraphicsPath As New GraphicsPath()
         oGraphicsPath.StartFigure()
         oGraphicsPath.AddArc(New Rectangle(0, 0, 30, 30), 180, 90)
@@ -78,12 +78,12 @@ Public Class AutoUpdate
         constructed = True
     End Sub
 
-    Private Sub ab_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown, pBoxMain.MouseDown
+    Private Sub Drag_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown, pBoxMain.MouseDown
         X = Control.MousePosition.X - Me.Location.X
         Y = Control.MousePosition.Y - Me.Location.Y
     End Sub
 
-    Private Sub ab_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove, pBoxMain.MouseMove
+    Private Sub Drag_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove, pBoxMain.MouseMove
         If e.Button = Windows.Forms.MouseButtons.Left Then
             newPoint = MousePosition
             newPoint.X -= (X)
@@ -102,9 +102,9 @@ Public Class AutoUpdate
             finished = False
 
             Dim client = New WebClient()
-            Dim respon As HttpWebResponse
+            Dim response As HttpWebResponse
             Try
-                respon = DirectCast(DirectCast(HttpWebRequest.Create(versonFile), HttpWebRequest).GetResponse(), HttpWebResponse)
+                response = DirectCast(DirectCast(HttpWebRequest.Create(versionFile), HttpWebRequest).GetResponse(), HttpWebResponse)
 
             Catch ex As Exception
                 Label1.Text = "Cannot get update info, are you connected to the internet and the website online? You can still attempt to launch the game."
@@ -124,7 +124,7 @@ Public Class AutoUpdate
                 Exit Sub
             End Try
 
-            Dim reader As New StreamReader(respon.GetResponseStream())
+            Dim reader As New StreamReader(response.GetResponseStream())
             Dim data As String() = reader.ReadToEnd().Split(New Char() {Convert.ToChar(vbCr)})
             reader.Close()
 
@@ -150,17 +150,17 @@ Public Class AutoUpdate
                     newDat = Split(data(i), "|")
                     f(i) = New VersionData(CInt(newDat(0).Trim()), newDat(1).Trim(), newDat(2).Trim(), newDat(3).Trim())
                 Next
-                Dim dX As String()
+                Dim launcherData As String()
 
-                dX = Split(data(data.Count - 1).Trim, "|")
-                Dim dhash As String = dX(1).Trim
-                Dim zhash As String = dX(2).Trim
+                launcherData = Split(data(data.Count - 1).Trim, "|")
+                Dim launcherZipHash As String = launcherData(1).Trim
+                Dim launcherExeHash As String = launcherData(2).Trim
 
-                Dim ver As Version = New Version(dX(0).Trim)
+                Dim ver As Version = New Version(launcherData(0).Trim)
 
                 If ver <> New Version(Application.ProductVersion) Then
                     If MessageBox.Show(Me, "There is a new launcher version! Click OK to start download...", "New Launcher Version Detected!", MessageBoxButtons.OK, MessageBoxIcon.Error) = Windows.Forms.DialogResult.OK Then
-                        CheckForLauncherUpdates(dhash, zhash)
+                        CheckForLauncherUpdates(launcherZipHash, launcherExeHash)
                     End If
 
                     cpbMain.Text = "Launcher" & vbNewLine & "Requires" & vbNewLine & "Update"
@@ -197,7 +197,7 @@ Public Class AutoUpdate
 
             totalFiles = 0
             totalCount = 0
-            AddHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback2
+            AddHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback
             AddHandler client.DownloadProgressChanged, AddressOf DownloadProgressCallback
 
             Dim exeHash As String
@@ -584,7 +584,7 @@ Public Class AutoUpdate
 
             totalFiles = 0
             totalCount = 0
-            AddHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback2
+            AddHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback
             AddHandler client.DownloadProgressChanged, AddressOf DownloadProgressCallback
 
             sizeUp = True
@@ -816,7 +816,7 @@ Public Class AutoUpdate
             WriteLog("Unknown Error, but caught the exception.", ex)
         End Try
     End Sub
-    Private Sub DownloadFileCallback2(sender As Object, e As AsyncCompletedEventArgs)
+    Private Sub DownloadFileCallback(sender As Object, e As AsyncCompletedEventArgs)
         downloaded = True
     End Sub
 
@@ -837,13 +837,13 @@ Public Class AutoUpdate
     Public Sub ChangeFontName(aForm As Form, aFont As FontFamily)
         Try
             If aForm.HasChildren Then
-                For Each kont As Control In aForm.Controls
-                    If kont.HasChildren Then
-                        For Each child As Control In kont.Controls
+                For Each innerControl As Control In aForm.Controls
+                    If innerControl.HasChildren Then
+                        For Each child As Control In innerControl.Controls
                             ChangeFontName(child, aFont)
                         Next
                     End If
-                    ChangeFontName(kont, aFont)
+                    ChangeFontName(innerControl, aFont)
                 Next
             End If
         Catch ex As Exception
@@ -911,7 +911,7 @@ Public Class AutoUpdate
         End Try
     End Sub
 
-    Private Sub Form1_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
+    Private Sub AutoUpdate_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         ' Mono raises Shown inside the Visible = True that fixperm and fixicons set before End; Windows
         ' raises it later, from the message loop.
         If Not constructed Then Exit Sub
@@ -957,8 +957,8 @@ Public Class AutoUpdate
     Private Sub CheckOnline()
         Dim LSConnect = New WebClient()
         Try
-            Dim LSrespon As HttpWebResponse = DirectCast(DirectCast(HttpWebRequest.Create(uptimeFile), HttpWebRequest).GetResponse(), HttpWebResponse)
-            Dim LSreader As New StreamReader(LSrespon.GetResponseStream())
+            Dim LSresponse As HttpWebResponse = DirectCast(DirectCast(HttpWebRequest.Create(uptimeFile), HttpWebRequest).GetResponse(), HttpWebResponse)
+            Dim LSreader As New StreamReader(LSresponse.GetResponseStream())
             Dim LSdata As String() = LSreader.ReadToEnd().Split(New Char() {Convert.ToChar(vbCr)})
             LSreader.Close()
             If LSdata(0) = "1" Then
@@ -1043,12 +1043,12 @@ Public Class AutoUpdate
                 btnPlay.Text = "Updating."
             End If
 
-            If HL Then
+            If logHighlighted Then
                 btnLog.Image = My.Resources.Log2
-                HL = False
+                logHighlighted = False
             Else
                 btnLog.Image = My.Resources.Log1
-                HL = True
+                logHighlighted = True
             End If
         Catch ex As Exception
             Label1.Text = "Error: Unknown Error"
@@ -1101,7 +1101,7 @@ Public Class AutoUpdate
             Using stream As FileStream = File.OpenRead(file_name)
                 stream.Position = 0
                 hash = hasher.ComputeHash(stream)
-                Dim s As String = PrintByteArray(hash)
+                Dim s As String = ByteArrayToHex(hash)
                 stream.Close()
                 Return s
             End Using
@@ -1112,7 +1112,7 @@ Public Class AutoUpdate
         Return ""
     End Function
 
-    Function PrintByteArray(array As Byte()) As String
+    Function ByteArrayToHex(array As Byte()) As String
         Try
             Dim st As String = ""
             For i As Integer = 0 To array.Length - 1
