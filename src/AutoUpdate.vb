@@ -104,7 +104,7 @@ Public Class AutoUpdate
             Dim client = New WebClient()
             Dim response As HttpWebResponse
             Try
-                response = DirectCast(DirectCast(HttpWebRequest.Create(versionFile), HttpWebRequest).GetResponse(), HttpWebResponse)
+                response = DirectCast(WebRequest.Create(versionFile).GetResponse(), HttpWebResponse)
 
             Catch ex As Exception
                 Label1.Text = "Cannot get update info, are you connected to the internet and the website online? You can still attempt to launch the game."
@@ -125,7 +125,7 @@ Public Class AutoUpdate
             End Try
 
             Dim reader As New StreamReader(response.GetResponseStream())
-            Dim data As String() = reader.ReadToEnd().Split(New Char() {Convert.ToChar(vbCr)})
+            Dim data As String() = reader.ReadToEnd().Split(ControlChars.Cr)
             reader.Close()
 
             Try
@@ -955,11 +955,10 @@ Public Class AutoUpdate
     End Sub
 
     Private Sub CheckOnline()
-        Dim LSConnect = New WebClient()
         Try
-            Dim LSresponse As HttpWebResponse = DirectCast(DirectCast(HttpWebRequest.Create(uptimeFile), HttpWebRequest).GetResponse(), HttpWebResponse)
+            Dim LSresponse As HttpWebResponse = DirectCast(WebRequest.Create(uptimeFile).GetResponse(), HttpWebResponse)
             Dim LSreader As New StreamReader(LSresponse.GetResponseStream())
-            Dim LSdata As String() = LSreader.ReadToEnd().Split(New Char() {Convert.ToChar(vbCr)})
+            Dim LSdata As String() = LSreader.ReadToEnd().Split(ControlChars.Cr)
             LSreader.Close()
             If LSdata(0) = "1" Then
                 onlineServer = 1
@@ -1096,14 +1095,9 @@ Public Class AutoUpdate
     Public Function hash_generator(file_name As String) As String
         Try
             Dim hasher As MD5 = MD5.Create()
-            Dim hash As Byte()
             ' Compute the hash of the fileStream.
             Using stream As FileStream = File.OpenRead(file_name)
-                stream.Position = 0
-                hash = hasher.ComputeHash(stream)
-                Dim s As String = ByteArrayToHex(hash)
-                stream.Close()
-                Return s
+                Return ByteArrayToHex(hasher.ComputeHash(stream))
             End Using
         Catch ex As Exception
             Label1.Text = "Error: Unknown Error"
