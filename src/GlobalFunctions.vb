@@ -13,7 +13,7 @@ Module GlobalFunctions
     Public Processes() As Process
 #End Region
 
-#Region "Private Varibles"
+#Region "Private Variables"
     ' Managed INI read and write with the kernel32 names and parameters, so DBRead and DBWrite work
     ' where kernel32 is not to be had: sections and keys match without case, values are trimmed.
     Private Function GetPrivateProfileString(ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
@@ -62,7 +62,7 @@ Module GlobalFunctions
 
     Private Declare Function FlushPrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As Integer, ByVal lpKeyName As Integer, ByVal lpString As Integer, ByVal lpFileName As String) As Integer
 
-    Private ReadOnly RandomObject As New Object()
+    Private ReadOnly profileLock As New Object()
     Private currentUserIdentity As WindowsIdentity = System.Security.Principal.WindowsIdentity.GetCurrent()
 #End Region
 
@@ -204,7 +204,7 @@ Module GlobalFunctions
 
     Public Sub DBWrite(PathToFile As String, Section As String, Key As String, Value As String)
         On Error Resume Next
-        SyncLock (RandomObject)
+        SyncLock (profileLock)
             WritePrivateProfileString(Section, Key, Value, PathToFile)
             FlushPrivateProfileString(Nothing, Nothing, Nothing, PathToFile)
         End SyncLock
@@ -212,7 +212,7 @@ Module GlobalFunctions
 
     Public Function DBRead(PathToFile As String, Section As String, Key As String, Defaulted As String) As String
         On Error Resume Next
-        SyncLock (RandomObject)
+        SyncLock (profileLock)
             DBRead = ""
             Dim size As Integer
             Dim result As New StringBuilder(20000)
