@@ -23,7 +23,7 @@ Partial Class Config
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.FolderBrowserDialog = New System.Windows.Forms.FolderBrowserDialog()
-        Me.btnPlay = New System.Windows.Forms.Button()
+        Me.btnChangePath = New System.Windows.Forms.Button()
         Me.Button1 = New System.Windows.Forms.Button()
         Me.Button2 = New System.Windows.Forms.Button()
         Me.btnOpenFolder = New System.Windows.Forms.Button()
@@ -35,20 +35,20 @@ Partial Class Config
         Me.FolderBrowserDialog.Description = "Please select a folder to use. This will move over all the files and folders to " &
     "the directory you select! THE NEW DIRECTORY MUST BE EMPTY!"
         '
-        'btnPlay
+        'btnChangePath
         '
-        Me.btnPlay.BackColor = System.Drawing.Color.Black
-        Me.btnPlay.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
-        Me.btnPlay.FlatStyle = System.Windows.Forms.FlatStyle.System
-        Me.btnPlay.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.btnPlay.ForeColor = System.Drawing.Color.White
-        Me.btnPlay.Location = New System.Drawing.Point(13, 43)
-        Me.btnPlay.Margin = New System.Windows.Forms.Padding(4, 3, 4, 3)
-        Me.btnPlay.Name = "btnPlay"
-        Me.btnPlay.Size = New System.Drawing.Size(152, 25)
-        Me.btnPlay.TabIndex = 74
-        Me.btnPlay.Text = "Change Path"
-        Me.btnPlay.UseVisualStyleBackColor = False
+        Me.btnChangePath.BackColor = System.Drawing.Color.Black
+        Me.btnChangePath.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
+        Me.btnChangePath.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.btnChangePath.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnChangePath.ForeColor = System.Drawing.Color.White
+        Me.btnChangePath.Location = New System.Drawing.Point(13, 43)
+        Me.btnChangePath.Margin = New System.Windows.Forms.Padding(4, 3, 4, 3)
+        Me.btnChangePath.Name = "btnChangePath"
+        Me.btnChangePath.Size = New System.Drawing.Size(152, 25)
+        Me.btnChangePath.TabIndex = 74
+        Me.btnChangePath.Text = "Change Path"
+        Me.btnChangePath.UseVisualStyleBackColor = False
         '
         'Button1
         '
@@ -121,7 +121,7 @@ Partial Class Config
         Me.Controls.Add(Me.btnOpenFolder)
         Me.Controls.Add(Me.Button2)
         Me.Controls.Add(Me.Button1)
-        Me.Controls.Add(Me.btnPlay)
+        Me.Controls.Add(Me.btnChangePath)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.Name = "Config"
         Me.ShowIcon = False
@@ -134,7 +134,7 @@ Partial Class Config
     End Sub
 
     Friend WithEvents FolderBrowserDialog As FolderBrowserDialog
-    Friend WithEvents btnPlay As Button
+    Friend WithEvents btnChangePath As Button
     Friend WithEvents Button1 As Button
     Friend WithEvents Button2 As Button
     Friend WithEvents btnOpenFolder As Button

@@ -22,7 +22,7 @@ Public Class Config
         Me.Close()
     End Sub
 
-    Private Sub btnPlay_Click(sender As Object, e As EventArgs) Handles btnPlay.Click
+    Private Sub btnChangePath_Click(sender As Object, e As EventArgs) Handles btnChangePath.Click
         Dim res = FolderBrowserDialog.ShowDialog()
         If (res = DialogResult.OK) Then
             CheckIfRunningAndKill()

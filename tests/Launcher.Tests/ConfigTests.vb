@@ -35,7 +35,7 @@ Public Class ConfigTests
 
     Private Shared Sub ChangePath(config As Form, folder As String)
         DirectCast(config, Config).FolderBrowserDialog.SelectedPath = folder
-        DirectCast(config, Config).btnPlay.PerformClick()
+        DirectCast(config, Config).btnChangePath.PerformClick()
     End Sub
 
     <Fact>
