@@ -1,6 +1,6 @@
 Imports Launcher
 
-' The config dialog and the launcher's fixperm and fixicons runs (jobs 11 and 12).
+' The config dialog and the launcher's fixperm and fixicons runs.
 Public Class ConfigTests
     Inherits Harness
 

@@ -1,6 +1,6 @@
 Imports Launcher
 
-' Start-up and exit (jobs 1 and 13), and the rules they rest on: Important.dat, the window's growth, the log.
+' Start-up and exit, and the rules they rest on: Important.dat, the window's growth, the log.
 Public Class StartupTests
     Inherits Harness
 

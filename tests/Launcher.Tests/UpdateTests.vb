@@ -1,6 +1,6 @@
 Imports Launcher
 
-' Server status, update check, game update, launch, auto launch and self-update (jobs 2 to 7).
+' Server status, update check, game update, launch, auto launch and self-update.
 Public Class UpdateTests
     Inherits Harness
 
